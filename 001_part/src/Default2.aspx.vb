@@ -255,7 +255,7 @@ Public Class Default2
             Me.Label3.Text = "* ไม่พบข้อมูลนักเรียนหมายเลขประจำตัว [" + vStudentID + "] *"
             ' Server.Transfer ends this request. Lines below that read Rows(0) are not reached
             ' when sign-in fails.
-            Me.Server.Transfer("Default2.aspx")
+            Me.Server.Transfer("Default.aspx")
         End If
 
         Dim nomyam As Integer

@@ -63,7 +63,7 @@ Public Class JobTests
         ' nCredits of the four subjects: 1.5 + 1.0 + 1.0 + 2.0, not their listed credits (4.5).
         Assert.Contains("nTTL: 5.5", lines)
         Assert.Matches("^A5: \d\d:\d\d-\d\d/\d\d/" & (Now.Year + 543) & "$", lines.Find(Function(l) l.StartsWith("A5:")))
-        Dim rows = lines.Where(Function(l) l.Contains(" | ")).ToList()
+        Dim rows = Visitor.PdfRows(lines)
         Assert.Equal({"มผ", "0", "ร", "มส"}, rows.Select(Function(r) r.Split(" | ")(9)))
         Assert.Contains("M21101 | satamcieMht | 1 | 1.5 | 1.5 | 10 | 8 | 10 | 28 | 0 |  | T01 | Suda", rows)
         Assert.True(File.Exists(IO.Path.Combine(Visitor.SiteDir, "report", "rf10001.pdf")))
@@ -83,7 +83,7 @@ Public Class JobTests
         Assert.Equal({"M21101 | satamcieMht | 1 | 1.5 | 60 | 60 | 10 | 8 | 10 | 28 | 0 |  | 2 | 1",
                       "T21101 | Thai | 1 | 1.5 | 60 | 60 | 30 | 25 | 30 | 85 | 3.5 |  | 3 | 3",
                       "H21101 | naElHtdtoiuhea c | 2 | 0.5 | 20 | 20 | 15 | 10 | 0 | 25 | มส |  | 1 | 1"},
-                     lines.Where(Function(l) l.Contains(" | ")))
+                     Visitor.PdfRows(lines))
         Assert.True(File.Exists(IO.Path.Combine(Visitor.SiteDir, "report", "rp10001.pdf")))
     End Sub
 
@@ -120,8 +120,7 @@ Public Class JobTests
         Assert.Equal("Report pp1a.rpt", lines(0))
         Assert.Contains("f0: ระเบียนแสดงผลการเรียนหลักสูตรแกนกลางการศึกษาขั้นพื้นฐาน", lines)
         Assert.Contains("f26: ผ่าน", lines)
-        Assert.Equal({"1", "2", "3"}, lines.Where(Function(l) l.Contains(" | ")).Select(Function(r) r.Split(" | ")(2)))
-        Assert.True(lines.Where(Function(l) l.Contains(" | ")).All(Function(r) r.Split(" | ")(1) = "1"))
+        Assert.Equal({"10001 | 1 | 1", "10001 | 1 | 2", "10001 | 1 | 3"}, Visitor.PdfRows(lines).Select(Function(r) r.Substring(0, 13)))
         Assert.True(File.Exists(IO.Path.Combine(Visitor.SiteDir, "report", "pp1a10001.pdf")))
     End Sub
 
@@ -136,8 +135,7 @@ Public Class JobTests
         ' f91 holds a single quote: fquote doubles it inside the formula's string literal.
         Assert.Contains("f20: Ms. O'Neil", lines)
         Assert.Contains("foot_date: Report from Secondary56 Web Module for Student ID 10001", lines)
-        Assert.Equal({"4", "5"}, lines.Where(Function(l) l.Contains(" | ")).Select(Function(r) r.Split(" | ")(2)))
-        Assert.True(lines.Where(Function(l) l.Contains(" | ")).All(Function(r) r.Split(" | ")(1) = "2"))
+        Assert.Equal({"10001 | 2 | 4", "10001 | 2 | 5"}, Visitor.PdfRows(lines).Select(Function(r) r.Substring(0, 13)))
         Assert.True(File.Exists(IO.Path.Combine(Visitor.SiteDir, "report", "pp1b10001.pdf")))
     End Sub
 

@@ -67,6 +67,11 @@ Public Class Visitor
         Return Regex.Matches(Text, "^\((.*)\) '$", RegexOptions.Multiline).Select(Function(m) m.Groups(1).Value.Replace("\(", "(").Replace("\)", ")").Replace("\\", "\")).ToList()
     End Function
 
+    ' The PDF's data rows: the lines whose values the stand-in joins with " | ".
+    Public Shared Function PdfRows(pdfLines As List(Of String)) As List(Of String)
+        Return pdfLines.Where(Function(l) l.Contains(" | ")).ToList()
+    End Function
+
     ' Replaces a file of the staged site while the action runs.
     Public Shared Sub WithSiteFile(name As String, content As String, action As Action)
         Dim path As String = IO.Path.Combine(SiteDir, name)

@@ -52,7 +52,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
     End Class
 
     Public Class FormulaFieldDefinition
-        Public Property Name As String
+        Friend Property Name As String
         Public Property Text As String = ""
     End Class
 

@@ -20,7 +20,7 @@ Namespace System.Data.OleDb
             Sqlite = New SqliteConnection("Data Source=" & source & ";FailIfMissing=True")
         End Sub
 
-        Public ReadOnly Property State As ConnectionState
+        Friend ReadOnly Property State As ConnectionState
             Get
                 Return Sqlite.State
             End Get

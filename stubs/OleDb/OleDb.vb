@@ -14,8 +14,13 @@ Namespace System.Data.OleDb
             Dim source As String = ""
             For Each part As String In connectionString.Split(";"c)
                 Dim pair() As String = part.Split(New Char() {"="c}, 2)
-                If pair.Length = 2 AndAlso pair(0).Trim().ToLowerInvariant() = "data source" Then source = pair(1).Trim()
-                If pair.Length = 2 AndAlso pair(0).Trim().ToLowerInvariant() = "jet oledb:database password" Then password = pair(1)
+                If pair.Length < 2 Then Continue For
+                Select Case pair(0).Trim().ToLowerInvariant()
+                    Case "data source"
+                        source = pair(1).Trim()
+                    Case "jet oledb:database password"
+                        password = pair(1)
+                End Select
             Next
             Sqlite = New SqliteConnection("Data Source=" & source & ";FailIfMissing=True")
         End Sub

@@ -85,6 +85,14 @@ Public Class ReorderRules
     End Sub
 
     <Fact>
+    Public Sub ThaiNameFollowsTheThaiCodePage()
+        ' "สมชาย๛ใจดีมาก" (13) gives "กมดใยชส"+"มา๛จีา"; under code page 874 (the site's th-TH) its Asc
+        ' sum is 2572, Mod 9 = 7: 16 columns, one row, read as it is; ๛ (251) becomes a space.
+        visitor.SignIn("Button1", "30003", "01/02/2552")
+        Assert.StartsWith("หมายเลขประจำตัว 30003  ชื่อ-สกุล กมดใยชสมา จีา  ชั้น", visitor.Label("Label3"))
+    End Sub
+
+    <Fact>
     Public Sub GraduationRecordNamesAndTitles()
         ' Width 7: "Science" (7) stays, "Mathematics" gives "satMahmtcie" (1136 Mod 7 = 2: 9 columns).
         ' Width 6: "Art" stays, "Thai Language" gives "eg TinugaaahL" (1226 Mod 6 = 2: 8 columns, 2 rows).

@@ -6,6 +6,7 @@ INSERT INTO SchoolInformation VALUES ('10101234', 'ตัวอย่างว�
 INSERT INTO Telroren_Sollavia VALUES ('16/12/2569', '2569', '2', 40, 41, 42, 43, 44, 45, 100);
 INSERT INTO student VALUES ('10001', '1100100000011', 'Kanda Srisuk', '12/05/2553', 3, '2', 7, 0, 5.5, 1.0, 1.5, 1.0, 6.5, 2.5, 1.2, 2.75, 2.5, 2.1, 0, 0, 0, 57, 1234, '2569');
 INSERT INTO student VALUES ('20002', '1100100000022', 'Nida Dee', '03/11/2551', 5, '1', 3, 4, 6.0, 1.0, 6.0, 1.0, 7.0, 7.0, 3.45, 3.2, 3.4, 3.5, 3.6, 3.7, 3.8, 2, 15, '2569');
+INSERT INTO student VALUES ('30003', '1100100000033', 'สมชาย๛ใจดีมาก', '01/02/2552', 3, '1', 9, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, '2569');
 INSERT INTO SUBJECTS VALUES ('M21101', 'M21101', 'Mathematics', '1', 1.5, 1.5);
 INSERT INTO SUBJECTS VALUES ('T21101', 'T21101', 'Thai', '1', 1.5, 1.5);
 INSERT INTO SUBJECTS VALUES ('S21101', 'S21101', 'Science', '1', 1.5, 1.0);

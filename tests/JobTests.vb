@@ -18,6 +18,11 @@ Public Class JobTests
         Assert.Equal("[" & home & "/" & visits & "]", visitor.Label("Label4"))
         Assert.Equal(visits.ToString(), File.ReadAllText(IO.Path.Combine(Visitor.SiteDir, "nCounter.txt")))
         Assert.Equal(home, Number("SELECT RecStatus9 FROM Telroren_Sollavia"))
+        ' Twenty visits at once: each one is counted.
+        Using client As New HttpClient()
+            Task.WaitAll(Enumerable.Range(0, 20).Select(Function(i) client.GetAsync(Environment.GetEnvironmentVariable("SITE_URL") & "Default.aspx")).ToArray())
+        End Using
+        Assert.Equal((visits + 20).ToString(), File.ReadAllText(IO.Path.Combine(Visitor.SiteDir, "nCounter.txt")))
     End Sub
 
     <Fact>
@@ -32,6 +37,9 @@ Public Class JobTests
         visitor.SignIn("Button2", "10001", "12/05/2553")
         Assert.Contains("action=""/Default4.aspx""", visitor.Text)
         Assert.StartsWith("หมายเลขประจำตัว 10001  ชื่อ-สกุล", visitor.Label("Label3"))
+        ' 30003 has no PP1_Data row: the record page hands over to the semester transcript.
+        visitor.SignIn("Button2", "30003", "01/02/2552")
+        Assert.Equal("ระเบียนผลการเรียนภาคเรียนที่ 2  ปีการศึกษา 2569", visitor.Label("Label2"))
     End Sub
 
     <Fact>
@@ -67,6 +75,10 @@ Public Class JobTests
         Assert.Equal({"มผ", "0", "ร", "มส"}, rows.Select(Function(r) r.Split(" | ")(9)))
         Assert.Contains("M21101 | satamcieMht | 1 | 1.5 | 1.5 | 10 | 8 | 10 | 28 | 0 |  | T01 | Suda", rows)
         Assert.True(File.Exists(IO.Path.Combine(Visitor.SiteDir, "report", "rf10001.pdf")))
+        ' The report folder, where every PDF page writes, is not served: another visitor cannot fetch the file.
+        Dim stranger As New Visitor()
+        stranger.Open("report/rf10001.pdf")
+        Assert.Equal(HttpStatusCode.Forbidden, stranger.Status)
     End Sub
 
     <Fact>
@@ -120,6 +132,8 @@ Public Class JobTests
         Assert.Equal("Report pp1a.rpt", lines(0))
         Assert.Contains("f0: ระเบียนแสดงผลการเรียนหลักสูตรแกนกลางการศึกษาขั้นพื้นฐาน", lines)
         Assert.Contains("f26: ผ่าน", lines)
+        ' f23 holds a single quote: fquote doubles it inside the formula's string literal.
+        Assert.Contains("f23: O'Brien", lines)
         Assert.Equal({"10001 | 1 | 1", "10001 | 1 | 2", "10001 | 1 | 3"}, Visitor.PdfRows(lines).Select(Function(r) r.Substring(0, 13)))
         Assert.True(File.Exists(IO.Path.Combine(Visitor.SiteDir, "report", "pp1a10001.pdf")))
     End Sub

@@ -22,14 +22,17 @@ Public Class SignInRules
     End Sub
 
     <Fact>
-    Public Sub MasterPasswordSignsInAndLicenceLineNineReplacesIt()
+    Public Sub MasterPasswordIsLicenceLineNineOnly()
+        ' Without line 9 there is none: neither a built-in one nor an empty one signs anybody in.
         visitor.SignIn("Button1", "20002", "!@/#$/%^&*")
-        Assert.StartsWith("หมายเลขประจำตัว 20002  ชื่อ-สกุล Nida Dee", visitor.Label("Label3"))
+        Assert.Equal(NotFound & "20002] *", visitor.Label("Label3"))
+        visitor.SignIn("Button1", "20002", "")
+        Assert.Equal(NotFound & "20002] *", visitor.Label("Label3"))
         Dim licence As String = File.ReadAllText(IO.Path.Combine(Visitor.SiteDir, "SchoolLicense.txt"))
         Visitor.WithSiteFile("SchoolLicense.txt", licence & "Secret9" & vbLf,
             Sub()
-                visitor.SignIn("Button1", "20002", "!@/#$/%^&*")
-                Assert.Equal(NotFound & "20002] *", visitor.Label("Label3"))
+                visitor.SignIn("Button1", "20002", "Secret9")
+                Assert.StartsWith("หมายเลขประจำตัว 20002  ชื่อ-สกุล Nida Dee", visitor.Label("Label3"))
                 visitor.SignIn("Button2", "20002", "Secret9")
                 Assert.Contains("action=""/Default4.aspx""", visitor.Text)
             End Sub)
@@ -43,10 +46,12 @@ Public Class SignInRules
     End Sub
 
     <Fact>
-    Public Sub WithoutSigningInTheTranscriptEndsOnTheSignInPage()
-        visitor.Open("Default2.aspx")
-        Assert.Equal(HttpStatusCode.OK, visitor.Status)
-        Assert.Contains("ctl00$ContentPlaceHolder1$Button1", visitor.Text)
+    Public Sub WithoutSigningInEachRecordPageEndsOnTheSignInPage()
+        For Each page As String In {"Default2.aspx", "Default4.aspx", "PrintFailPdf.aspx", "PrintGradePdf.aspx", "PrintPP1Pdf.aspx", "PrintPP1Pdf2.aspx"}
+            visitor.Open(page)
+            Assert.Equal(HttpStatusCode.OK, visitor.Status)
+            Assert.Contains("ctl00$ContentPlaceHolder1$Button1", visitor.Text)
+        Next
         Dim nextVisitor As New Visitor()
         nextVisitor.Open("Default3.aspx")
         Assert.Equal(HttpStatusCode.OK, nextVisitor.Status)

@@ -271,13 +271,15 @@ Public Class Default4
         myConnectionTelroren = New OleDbConnection(cnstr4)
         'Select school record.
         Dim sel7 As String
-        ' Assumes a PP1_Data row exists for the ID. Rows(0) throws when the query returns none,
-        ' and this happens before the birthday check below runs.
+        ' Without a PP1_Data row for the ID the page goes where the not-found branch below goes.
         sel7 = "SELECT *  FROM [PP1_Data] where ID = ?"
         myAdapter7 = New OleDbDataAdapter(sel7, myConnectionTelroren)
         myAdapter7.SelectCommand.Parameters.AddWithValue("@ID", If(username, ""))
         myDataSet7 = New DataSet()
         myAdapter7.Fill(myDataSet7, "PP1_Data")
+        If myDataSet7.Tables("PP1_Data").Rows.Count = 0 Then
+            Server.Transfer("Default2.aspx")
+        End If
         Label1.Text = "โรงเรียน" & myDataSet7.Tables("PP1_Data").Rows(0).Item("f1").ToString() & "  " & myDataSet7.Tables("PP1_Data").Rows(0).Item("f7").ToString()
         ' Stored in session for later requests, such as the report pages reached through
         ' Server.Transfer.

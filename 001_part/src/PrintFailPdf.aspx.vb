@@ -96,6 +96,10 @@ Partial Public Class PrintFailPdf
         adapter01.SelectCommand.Parameters.AddWithValue("@ID", If(strStdID, ""))
         Dim FailData As New DataTable()
         adapter01.Fill(FailData)
+        ' Without a student row for the ID there is nothing to print: back to the sign-in page.
+        If FailData.Rows.Count = 0 Then
+            Server.Transfer("Default.aspx")
+        End If
 
         Dim adapter1 As New OleDbDataAdapter("Select top 1 sch_name,sch_PROVINCE from SchoolInformation", mycon)
         Dim data As New DataTable()
@@ -107,13 +111,13 @@ Partial Public Class PrintFailPdf
         Dim strmyreport As String = Server.MapPath("FailListByID.rpt")
         report.Load(strmyreport)
         report.Database.Tables(0).SetDataSource(InfoData)
-        ' Formula text is a Crystal string literal in single quotes, so these values must not
-        ' contain a single quote.
-        report.DataDefinition.FormulaFields("A1").Text = "'ผู้อำนวยการโรงเรียน" & data.Rows(0).Item("sch_name").ToString & "'"
-        report.DataDefinition.FormulaFields("A2").Text = "'" & Session.Item("PrintSNameF") & "'"
-        report.DataDefinition.FormulaFields("A3").Text = "'" & strStdID & "'"
-        report.DataDefinition.FormulaFields("A6").Text = "'" & Session.Item("PrintSNameX") & "'"
-        report.DataDefinition.FormulaFields("A8").Text = "'" & FailData.Rows(0).Item("xEDBE").ToString() & "'"
+        ' Formula text is a Crystal string literal in single quotes; fquote doubles any single
+        ' quote inside it.
+        report.DataDefinition.FormulaFields("A1").Text = "'ผู้อำนวยการโรงเรียน" & PrintPP1Pdf2.fquote(data.Rows(0).Item("sch_name").ToString) & "'"
+        report.DataDefinition.FormulaFields("A2").Text = "'" & PrintPP1Pdf2.fquote(Session.Item("PrintSNameF")) & "'"
+        report.DataDefinition.FormulaFields("A3").Text = "'" & PrintPP1Pdf2.fquote(strStdID) & "'"
+        report.DataDefinition.FormulaFields("A6").Text = "'" & PrintPP1Pdf2.fquote(Session.Item("PrintSNameX")) & "'"
+        report.DataDefinition.FormulaFields("A8").Text = "'" & PrintPP1Pdf2.fquote(FailData.Rows(0).Item("xEDBE").ToString()) & "'"
 
         report.DataDefinition.FormulaFields("A4").Text = "'Report from Secondary56 Web Module'"
         ' Prints HH:mm-dd/MM/yyyy with the year shifted by 543.
@@ -121,7 +125,7 @@ Partial Public Class PrintFailPdf
         report.DataDefinition.FormulaFields("nTTL").Text = "'" & nCreditSum.ToString() & "'"
 
         xImage = "~/SchoolLogo.jpg"
-        report.DataDefinition.FormulaFields("filelogo").Text = "'" & Server.MapPath(xImage) & "'"
+        report.DataDefinition.FormulaFields("filelogo").Text = "'" & PrintPP1Pdf2.fquote(Server.MapPath(xImage)) & "'"
 
         adapter0.Dispose()
         InfoData = Nothing

@@ -102,6 +102,10 @@ Partial Class PrintGradePdf
         dasb.SelectCommand.Parameters.AddWithValue("@ID", If(zStudentID, ""))
         tsb = New DataTable
         dasb.Fill(tsb)
+        ' Without a student row for the ID there is nothing to print: back to the sign-in page.
+        If tsb.Rows.Count = 0 Then
+            Server.Transfer("Default.aspx")
+        End If
 
         daInf = New OleDbDataAdapter("Select top 1 sch_name,sch_PROVINCE from SchoolInformation", cn)
         tinf = New DataTable
@@ -116,16 +120,16 @@ Partial Class PrintGradePdf
         myReportDocument.Load(Server.MapPath("ListByID.rpt"), OpenReportMethod.OpenReportByDefault)
         myReportDocument.Database.Tables(0).SetDataSource(tbl)
 
-        ' Each value is wrapped in single quotes so Crystal reads the formula as a string literal.
+        ' Each value is wrapped in single quotes so Crystal reads the formula as a string literal;
+        ' fquote doubles any single quote inside it.
         myReportDocument.DataDefinition.FormulaFields("A1").Text = "'" & "โรงเรียน" &
-                                                                   tinf.Rows(0)("sch_name").ToString() & "  " & tinf.Rows(0)("sch_PROVINCE").ToString() & "'"
-        ' Rows(0) of tsb, dt and tinf must exist. An unknown or empty student ID leaves tsb empty
-        ' and throws here.
+                                                                   PrintPP1Pdf2.fquote(tinf.Rows(0)("sch_name").ToString() & "  " & tinf.Rows(0)("sch_PROVINCE").ToString()) & "'"
+        ' Rows(0) of dt and tinf must exist.
         myReportDocument.DataDefinition.FormulaFields("A2").Text = "'" & "ชั้นมัธยมศึกษาปีที่ " & tsb.Rows(0)("xYearth").ToString() & "  " &
                                                                    "ปีการศึกษา " & tsb.Rows(0)("xEDBE").ToString() & "  " &
                                                                    "ภาคเรียนที่ " & dt.Rows(0)("xTerm").ToString() &
                                                                    "'"
-        myReportDocument.DataDefinition.FormulaFields("A3").Text = "'" & CType(Session("PrintSName"), String) & "'"
+        myReportDocument.DataDefinition.FormulaFields("A3").Text = "'" & PrintPP1Pdf2.fquote(CType(Session("PrintSName"), String)) & "'"
         myReportDocument.DataDefinition.FormulaFields("A4").Text = "'" & "รายงานจากโปรแกรมระเบียนผลการเรียนรายภาค [Semester2551 Internet Module]" & "'"
         myReportDocument.DataDefinition.FormulaFields("A5").Text = "'" & zPrintDate & "'"
         myReportDocument.DataDefinition.FormulaFields("C11").Text = "'" & tsb.Rows(0)("xUnitA").ToString() & "'"

@@ -38,6 +38,10 @@ Public Class PrintPP1Pdf2
         da_ppdata.SelectCommand.Parameters.AddWithValue("@ID", If(zID, ""))
         dt_ppdata = New DataTable
         da_ppdata.Fill(dt_ppdata)
+        ' Without a PP1_Data row for the ID there is nothing to print: back to the sign-in page.
+        If dt_ppdata.Rows.Count = 0 Then
+            Server.Transfer("Default.aspx")
+        End If
 
         da_ppbody = New OleDbDataAdapter(zSQL_ppbody, cnn_access)
         da_ppbody.SelectCommand.Parameters.AddWithValue("@ID", If(zID, ""))
@@ -156,7 +160,8 @@ Public Class PrintPP1Pdf2
         Server.Transfer("Default.aspx")
     End Sub
 
-    Private Function fquote(ByVal ztxt As String) As String
+    ' Doubles each single quote, so the text stays one string literal in a report formula.
+    Friend Shared Function fquote(ByVal ztxt As String) As String
         If ztxt Is Nothing Then
             Return ""
         End If

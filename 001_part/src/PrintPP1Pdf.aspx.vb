@@ -40,11 +40,14 @@ Partial Class PrintPP1Pdf
         zSql_result = "SELECT * from PP1_Body where (ID = ? and pg = '1' ) order by pCounter"
 
         zsql = New OleDb.OleDbDataAdapter(zSql_student, myconn)
-        ' Without a session UserID this looks up an empty ID. No student row then comes back, and
-        ' Rows(0) further down throws.
+        ' Without a session UserID this looks up an empty ID, and no student row comes back.
         zsql.SelectCommand.Parameters.AddWithValue("@ID", If(zxStdid, ""))
         ztable = New DataTable()
         zsql.Fill(ztable)
+        ' Without a PP1_Data row for the ID there is nothing to print: back to the sign-in page.
+        If ztable.Rows.Count = 0 Then
+            Server.Transfer("Default.aspx")
+        End If
 
         zsql2 = New OleDb.OleDbDataAdapter(zSql_result, myconn)
         zsql2.SelectCommand.Parameters.AddWithValue("@ID", If(zxStdid, ""))
@@ -69,48 +72,48 @@ Partial Class PrintPP1Pdf
         Dim rptPath As String = Server.MapPath("pp1a.rpt")
         myReportDocument.Load(rptPath, OpenReportMethod.OpenReportByDefault)
         myReportDocument.Database.Tables(0).SetDataSource(ztable2)
-        ' Each value is wrapped in single quotes so the formula holds a string literal. The
-        ' student query must return at least one row.
-        myReportDocument.DataDefinition.FormulaFields("f0").Text = "'" & ztable.Rows(0).Item("f0").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f1").Text = "'" & ztable.Rows(0).Item("f1").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f2").Text = "'" & ztable.Rows(0).Item("f2").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f3").Text = "'" & ztable.Rows(0).Item("f3").ToString & "'"
+        ' Each value is wrapped in single quotes so the formula holds a string literal; fquote
+        ' doubles any quote inside it.
+        myReportDocument.DataDefinition.FormulaFields("f0").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f0").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f1").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f1").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f2").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f2").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f3").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f3").ToString) & "'"
 
-        myReportDocument.DataDefinition.FormulaFields("f4").Text = "'" & showmyname(ztable.Rows(0).Item("f4").ToString, 6) & "'"
-        myReportDocument.DataDefinition.FormulaFields("f5").Text = "'" & ztable.Rows(0).Item("f5").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f6").Text = "'" & showmyname(ztable.Rows(0).Item("f6").ToString, 5) & "'"
-        myReportDocument.DataDefinition.FormulaFields("f7").Text = "'" & ztable.Rows(0).Item("f7").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f8").Text = "'" & ztable.Rows(0).Item("f8").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f9").Text = "'" & ztable.Rows(0).Item("f9").ToString & "'"
+        myReportDocument.DataDefinition.FormulaFields("f4").Text = "'" & PrintPP1Pdf2.fquote(showmyname(ztable.Rows(0).Item("f4").ToString, 6)) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f5").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f5").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f6").Text = "'" & PrintPP1Pdf2.fquote(showmyname(ztable.Rows(0).Item("f6").ToString, 5)) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f7").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f7").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f8").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f8").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f9").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f9").ToString) & "'"
 
-        myReportDocument.DataDefinition.FormulaFields("f10").Text = "'" & showmyname(ztable.Rows(0).Item("f10").ToString, 4) & "'"
-        myReportDocument.DataDefinition.FormulaFields("f11").Text = "'" & ztable.Rows(0).Item("f11").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f12").Text = "'" & ztable.Rows(0).Item("f12").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f13").Text = "'" & ztable.Rows(0).Item("f13").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f14").Text = "'" & ztable.Rows(0).Item("f14").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f15").Text = "'" & ztable.Rows(0).Item("f15").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f16").Text = "'" & ztable.Rows(0).Item("f16").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f17").Text = "'" & ztable.Rows(0).Item("f17").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f18").Text = "'" & ztable.Rows(0).Item("f18").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f19").Text = "'" & ztable.Rows(0).Item("f19").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f21").Text = "'" & ztable.Rows(0).Item("f21").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f20").Text = "'" & showmyname(ztable.Rows(0).Item("f20").ToString, 5) & "'"
-        myReportDocument.DataDefinition.FormulaFields("f22").Text = "'" & showmyname(ztable.Rows(0).Item("f22").ToString, 6) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f10").Text = "'" & PrintPP1Pdf2.fquote(showmyname(ztable.Rows(0).Item("f10").ToString, 4)) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f11").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f11").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f12").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f12").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f13").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f13").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f14").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f14").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f15").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f15").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f16").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f16").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f17").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f17").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f18").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f18").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f19").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f19").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f21").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f21").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f20").Text = "'" & PrintPP1Pdf2.fquote(showmyname(ztable.Rows(0).Item("f20").ToString, 5)) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f22").Text = "'" & PrintPP1Pdf2.fquote(showmyname(ztable.Rows(0).Item("f22").ToString, 6)) & "'"
 
-        myReportDocument.DataDefinition.FormulaFields("f23").Text = "'" & ztable.Rows(0).Item("f23").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f24").Text = "'" & ztable.Rows(0).Item("f24").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f25").Text = "'" & ztable.Rows(0).Item("f25").ToString & "'"
-        myReportDocument.DataDefinition.FormulaFields("f26").Text = "'" & ztable.Rows(0).Item("f26").ToString & "'"
+        myReportDocument.DataDefinition.FormulaFields("f23").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f23").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f24").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f24").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f25").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f25").ToString) & "'"
+        myReportDocument.DataDefinition.FormulaFields("f26").Text = "'" & PrintPP1Pdf2.fquote(ztable.Rows(0).Item("f26").ToString) & "'"
 
 
-        myReportDocument.DataDefinition.FormulaFields("foot_date").Text = "'Report from Secondary56 Web Module for Student ID " & zxStdid & "'"
+        myReportDocument.DataDefinition.FormulaFields("foot_date").Text = "'Report from Secondary56 Web Module for Student ID " & PrintPP1Pdf2.fquote(zxStdid) & "'"
 
 
         myReportDocument.DataDefinition.FormulaFields("time_date").Text = "'" & digit2(Now.Hour) & ":" & digit2(Now().Minute) & "-" & digit2(Now().Day) & "/" & digit2(Now().Month) & "/" & digit2(Now().Year + 543) & "'"
 
         ' The report gets the physical path of the photo named after field f8.
         zpicpath = "~/studphoto/id" & ztable.Rows(0).Item("f8").ToString & ".jpg"
-        myReportDocument.DataDefinition.FormulaFields("P76").Text = "'" & Server.MapPath(zpicpath) & "'"
+        myReportDocument.DataDefinition.FormulaFields("P76").Text = "'" & PrintPP1Pdf2.fquote(Server.MapPath(zpicpath)) & "'"
 
 
         zsql.Dispose()

@@ -12,7 +12,9 @@ Imports System.IO
 Partial Class _Default
     Inherits System.Web.UI.Page
 
-    Dim pass_all As String = "!@/#$/%^&*"
+    ' The master password is licence line 9; without that line there is none.
+    Dim pass_all As String
+    Shared ReadOnly nCounterLock As New Object
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
         Session.Timeout = 10
@@ -32,25 +34,28 @@ Partial Class _Default
         Dim my_today As String = ""
         Dim myDBFile1 As String = ""
         Dim my_Count As Long
-        Dim aFileStream0 As New FileStream(my_file_path, FileMode.Open)
-        Dim aStreamWriter As New StreamReader(aFileStream0)
+        ' One visit at a time reads and rewrites the counter, so no count is lost.
+        SyncLock nCounterLock
+            Dim aFileStream0 As New FileStream(my_file_path, FileMode.Open)
+            Dim aStreamWriter As New StreamReader(aFileStream0)
 
-        my_Count = 0
-        my_name_yesterday = aStreamWriter.ReadLine
-        If my_name_yesterday = Nothing Then
-            my_Count = 1
-        Else
-            my_Count = Val(my_name_yesterday) + 1
-        End If
+            my_Count = 0
+            my_name_yesterday = aStreamWriter.ReadLine
+            If my_name_yesterday = Nothing Then
+                my_Count = 1
+            Else
+                my_Count = Val(my_name_yesterday) + 1
+            End If
 
-        aStreamWriter.Close()
-        aFileStream0.Close()
+            aStreamWriter.Close()
+            aFileStream0.Close()
 
-        myFileStream = New FileStream(my_file_path, FileMode.Create)
-        Dim myStreamWriter As New StreamWriter(myFileStream)
-        myStreamWriter.Write(my_Count.ToString)
-        myStreamWriter.Close()
-        myFileStream.Close()
+            myFileStream = New FileStream(my_file_path, FileMode.Create)
+            Dim myStreamWriter As New StreamWriter(myFileStream)
+            myStreamWriter.Write(my_Count.ToString)
+            myStreamWriter.Close()
+            myFileStream.Close()
+        End SyncLock
 
         Dim myLisence As String
         myLisence = "None"
@@ -227,7 +232,7 @@ Partial Class _Default
         thaiblood_dataConnect_bridge1 = New OleDbConnection(thaiblood_connect_string1)
 
         thaiblood_SelectCommand_str1 = ""
-        If pass_all = my_password Then
+        If String.Equals(pass_all, my_password) Then
             thaiblood_SelectCommand_str1 = "SELECT [ID], [NAMEX] , [xYearth], [xROOM],[xORDINAL],[BIRTHDAY] FROM [student] where ([id] = ? OR [PIN] = ? )"
         Else
             thaiblood_SelectCommand_str1 = "SELECT [ID], [NAMEX] , [xYearth], [xROOM],[xORDINAL],[BIRTHDAY] FROM [student] where ([id] = ? OR [PIN] = ? ) and (BIRTHDAY = ?)"
@@ -236,7 +241,7 @@ Partial Class _Default
         thaiblood_dataAdapter1 = New OleDbDataAdapter(thaiblood_SelectCommand_str1, thaiblood_dataConnect_bridge1)
         thaiblood_dataAdapter1.SelectCommand.Parameters.AddWithValue("@id", my_username)
         thaiblood_dataAdapter1.SelectCommand.Parameters.AddWithValue("@pin", my_username)
-        If pass_all <> my_password Then
+        If Not String.Equals(pass_all, my_password) Then
             thaiblood_dataAdapter1.SelectCommand.Parameters.AddWithValue("@birthday", my_password)
         End If
         thaiblood_mydata1 = New DataSet
@@ -379,7 +384,7 @@ Partial Class _Default
 
             my_username = thaiblood_mydata1.Tables("student").Rows(0)("ID").ToString()
             Label3.Text = "หมายเลขประจำตัว " + thaiblood_mydata1.Tables("student").Rows(0)("ID").ToString() + "  ชั้นมัธยมศึกษาปีที่ " + thaiblood_mydata1.Tables("student").Rows(0)("xYearth").ToString() + "/" + thaiblood_mydata1.Tables("student").Rows(0)("xROOM").ToString()
-            If my_password = thaiblood_mydata1.Tables("student").Rows(0)("BIRTHDAY").ToString() Or my_password = pass_all Then
+            If my_password = thaiblood_mydata1.Tables("student").Rows(0)("BIRTHDAY").ToString() Or String.Equals(my_password, pass_all) Then
                 Server.Transfer("Default4.aspx")
             End If
             Session.Remove("UserID")

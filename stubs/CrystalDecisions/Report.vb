@@ -106,9 +106,12 @@ Namespace CrystalDecisions.CrystalReports.Engine
         End Sub
 
         ' A formula of one quoted string shows the text inside the quotes, '' standing for '.
+        ' A single ' inside ends the string early, which the engine refuses as a formula error.
         Private Shared Function StringLiteral(formula As String) As String
             If formula.Length >= 2 AndAlso formula.StartsWith("'") AndAlso formula.EndsWith("'") Then
-                Return formula.Substring(1, formula.Length - 2).Replace("''", "'")
+                Dim text As String = formula.Substring(1, formula.Length - 2)
+                If text.Replace("''", "").Contains("'") Then Throw New InvalidOperationException("Formula error: text follows the end of the string in " & formula)
+                Return text.Replace("''", "'")
             End If
             Return formula
         End Function

@@ -1,4 +1,4 @@
-Imports System.Data.oleDb
+Imports System.Data.OleDb
 Imports System.IO
 Imports System.Configuration         '--- for รับค่า Config
 Imports CrystalDecisions.Shared

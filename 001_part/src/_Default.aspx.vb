@@ -37,17 +37,17 @@ Partial Class _Default
         ' One visit at a time reads and rewrites the counter, so no count is lost.
         SyncLock nCounterLock
             Dim aFileStream0 As New FileStream(my_file_path, FileMode.Open)
-            Dim aStreamWriter As New StreamReader(aFileStream0)
+            Dim aStreamReader0 As New StreamReader(aFileStream0)
 
             my_Count = 0
-            my_name_yesterday = aStreamWriter.ReadLine
+            my_name_yesterday = aStreamReader0.ReadLine
             If my_name_yesterday = Nothing Then
                 my_Count = 1
             Else
                 my_Count = Val(my_name_yesterday) + 1
             End If
 
-            aStreamWriter.Close()
+            aStreamReader0.Close()
             aFileStream0.Close()
 
             myFileStream = New FileStream(my_file_path, FileMode.Create)

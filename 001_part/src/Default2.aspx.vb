@@ -125,23 +125,23 @@ Public Class Default2
 
         ds1ax = New DataSet
         adp1ax.Fill(ds1ax, "student")
-        Dim myID As String
+        Dim myNAMEX As String
         '*************************************
 
         If ds1ax.Tables("student").Rows.Count = 1 Then
 
-            myID = ds1ax.Tables("student").Rows(0).Item("NAMEX").ToString
+            myNAMEX = ds1ax.Tables("student").Rows(0).Item("NAMEX").ToString
             Dim myNAME = ""
             Dim myMidNameLen As Integer
             ' Names of up to 9 characters are shown as stored. Longer ones are unscrambled below
             ' with a grid at least 9 wide.
             myMidNameLen = 9  '(ชื่อ+สกุล)
-            If myID.Length <= myMidNameLen Then
-                myNAME = myID
+            If myNAMEX.Length <= myMidNameLen Then
+                myNAME = myNAMEX
             Else
 
                 Dim ztxtmid As String
-                ztxtmid = myID
+                ztxtmid = myNAMEX
                 Dim ztxt1 As String
                 Dim mz As Integer
                 Dim mypos As Integer
@@ -180,12 +180,12 @@ Public Class Default2
                 End While
 
                 ztxt = ztxt + myleft
-                zccc = myID.Length
+                zccc = myNAMEX.Length
                 Dim myik, myik0 As Integer
                 myik = 0
 
                 For k1 = 1 To zccc
-                    myik = myik + Asc(myID.Substring(k1 - 1, 1))
+                    myik = myik + Asc(myNAMEX.Substring(k1 - 1, 1))
                 Next
                 ' Width is 9 + (sum of character codes mod 9), so it ranges from 9 to 17. For
                 ' example, a sum of 700 gives 700 mod 9 = 7, so the width is 16.

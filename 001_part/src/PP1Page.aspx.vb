@@ -680,35 +680,35 @@ Public Class Default4
 
     Protected Sub GridView1_RowDataBound(ByVal sender As Object, _
   ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles GridView1.RowDataBound
-        Dim BasePrice As DataRowView = e.Row.DataItem
+        Dim rowv As DataRowView = e.Row.DataItem
         With e.Row
             ' Rows whose result is "0", "ร", "มผ" or empty are shown in red. ToLower does not
             ' change these values. Header and footer rows have no DataItem; the RowType test must
             ' come first because AndAlso skips the rest when it fails.
             If e.Row.RowType = DataControlRowType.DataRow AndAlso _
-  (BasePrice(3).ToString.ToLower = "0" Or BasePrice(3).ToString.ToLower = "ร" Or BasePrice(3).ToString.ToLower = "มผ" Or BasePrice(3).ToString.ToLower = "") Then
+  (rowv(3).ToString.ToLower = "0" Or rowv(3).ToString.ToLower = "ร" Or rowv(3).ToString.ToLower = "มผ" Or rowv(3).ToString.ToLower = "") Then
                 .ForeColor = System.Drawing.Color.Red
             End If
         End With
     End Sub
     Protected Sub GridView2_RowDataBound(ByVal sender As Object, _
   ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles GridView2.RowDataBound
-        Dim BasePrice As DataRowView = e.Row.DataItem
+        Dim rowv As DataRowView = e.Row.DataItem
         With e.Row
             ' Same rule as GridView1; keep the three handlers in step.
             If e.Row.RowType = DataControlRowType.DataRow AndAlso _
-  (BasePrice(3).ToString.ToLower = "0" Or BasePrice(3).ToString.ToLower = "ร" Or BasePrice(3).ToString.ToLower = "มผ" Or BasePrice(3).ToString.ToLower = "") Then
+  (rowv(3).ToString.ToLower = "0" Or rowv(3).ToString.ToLower = "ร" Or rowv(3).ToString.ToLower = "มผ" Or rowv(3).ToString.ToLower = "") Then
                 .ForeColor = System.Drawing.Color.Red
             End If
         End With
     End Sub
     Protected Sub GridView3_RowDataBound(ByVal sender As Object, _
   ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles GridView3.RowDataBound
-        Dim BasePrice As DataRowView = e.Row.DataItem
+        Dim rowv As DataRowView = e.Row.DataItem
         With e.Row
             ' Same rule as GridView1; keep the three handlers in step.
             If e.Row.RowType = DataControlRowType.DataRow AndAlso _
-  (BasePrice(3).ToString.ToLower = "0" Or BasePrice(3).ToString.ToLower = "ร" Or BasePrice(3).ToString.ToLower = "มผ" Or BasePrice(3).ToString.ToLower = "") Then
+  (rowv(3).ToString.ToLower = "0" Or rowv(3).ToString.ToLower = "ร" Or rowv(3).ToString.ToLower = "มผ" Or rowv(3).ToString.ToLower = "") Then
                 .ForeColor = System.Drawing.Color.Red
             End If
         End With

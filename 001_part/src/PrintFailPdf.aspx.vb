@@ -34,7 +34,7 @@ Partial Public Class PrintFailPdf
 
         Dim strcon As String = MyNameTelroren()
         Dim mycon As New OleDbConnection(strcon)
-        Dim strStudentName As String = ""
+        Dim strStudentSQL As String = ""
         Dim strFailTable As String = "TRANSCRIPTS"
         Dim strTable As String = "CREDITS"
         Dim strSQL As String
@@ -57,7 +57,7 @@ Partial Public Class PrintFailPdf
             " INNER JOIN TEACHER ON TRANSCRIPTS.TeacCode = TEACHER.TeacCode " & _
             " WHERE (((TRANSCRIPTS.Grade) In ('0','ร','มผ','มส')) AND ((TRANSCRIPTS.ID)=?)) ORDER BY SUBJECTS.Types, SUBJECTS.SubjCode;"
 
-        strStudentName = "SELECT STUDENT.xUnitA, " & _
+        strStudentSQL = "SELECT STUDENT.xUnitA, " & _
             "STUDENT.xUnitB, " & _
             "STUDENT.xPassA, " & _
             "STUDENT.xPassB, " & _
@@ -79,25 +79,25 @@ Partial Public Class PrintFailPdf
         ' OleDb binds parameters by position, so the "@ID" name is ignored. A missing session ID
         ' is sent as an empty string.
         adapter0.SelectCommand.Parameters.AddWithValue("@ID", If(strStdID, ""))
-        Dim InfoData As New DataTable()
-        adapter0.Fill(InfoData)
+        Dim FailData As New DataTable()
+        adapter0.Fill(FailData)
 
         Dim nCreditSum As Single
         nCreditSum = 0
 
-        For Each dr As DataRow In InfoData.Rows
+        For Each dr As DataRow In FailData.Rows
             ' The report shows titles after showmyname has rearranged them.
             dr.SetField("Titles", showmyname(dr("Titles").ToString().Trim()))
             ' The total sums nCredits, not the Credits column the report lists.
             nCreditSum += dr("nCredits")
         Next
 
-        Dim adapter01 As New OleDbDataAdapter(strStudentName, mycon)
+        Dim adapter01 As New OleDbDataAdapter(strStudentSQL, mycon)
         adapter01.SelectCommand.Parameters.AddWithValue("@ID", If(strStdID, ""))
-        Dim FailData As New DataTable()
-        adapter01.Fill(FailData)
+        Dim StudentData As New DataTable()
+        adapter01.Fill(StudentData)
         ' Without a student row for the ID there is nothing to print: back to the sign-in page.
-        If FailData.Rows.Count = 0 Then
+        If StudentData.Rows.Count = 0 Then
             Server.Transfer("Default.aspx")
         End If
 
@@ -110,14 +110,14 @@ Partial Public Class PrintFailPdf
 
         Dim strmyreport As String = Server.MapPath("FailListByID.rpt")
         report.Load(strmyreport)
-        report.Database.Tables(0).SetDataSource(InfoData)
+        report.Database.Tables(0).SetDataSource(FailData)
         ' Formula text is a Crystal string literal in single quotes; fquote doubles any single
         ' quote inside it.
         report.DataDefinition.FormulaFields("A1").Text = "'ผู้อำนวยการโรงเรียน" & PrintPP1Pdf2.fquote(data.Rows(0).Item("sch_name").ToString) & "'"
         report.DataDefinition.FormulaFields("A2").Text = "'" & PrintPP1Pdf2.fquote(Session.Item("PrintSNameF")) & "'"
         report.DataDefinition.FormulaFields("A3").Text = "'" & PrintPP1Pdf2.fquote(strStdID) & "'"
         report.DataDefinition.FormulaFields("A6").Text = "'" & PrintPP1Pdf2.fquote(Session.Item("PrintSNameX")) & "'"
-        report.DataDefinition.FormulaFields("A8").Text = "'" & PrintPP1Pdf2.fquote(FailData.Rows(0).Item("xEDBE").ToString()) & "'"
+        report.DataDefinition.FormulaFields("A8").Text = "'" & PrintPP1Pdf2.fquote(StudentData.Rows(0).Item("xEDBE").ToString()) & "'"
 
         report.DataDefinition.FormulaFields("A4").Text = "'Report from Secondary56 Web Module'"
         ' Prints HH:mm-dd/MM/yyyy with the year shifted by 543.
@@ -128,10 +128,10 @@ Partial Public Class PrintFailPdf
         report.DataDefinition.FormulaFields("filelogo").Text = "'" & PrintPP1Pdf2.fquote(Server.MapPath(xImage)) & "'"
 
         adapter0.Dispose()
-        InfoData = Nothing
+        FailData = Nothing
 
         adapter01.Dispose()
-        FailData = Nothing
+        StudentData = Nothing
 
         adapter2.Dispose()
         data2 = Nothing

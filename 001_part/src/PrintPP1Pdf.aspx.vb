@@ -21,9 +21,9 @@ Partial Class PrintPP1Pdf
         Dim xconnection_string As String = MyNameTelroren()
         Dim myconn As OleDb.OleDbConnection
         myconn = New OleDb.OleDbConnection(xconnection_string)
-        Dim zsql As OleDb.OleDbDataAdapter
+        Dim zadapter As OleDb.OleDbDataAdapter
         Dim ztable As DataTable
-        Dim zsql2 As OleDb.OleDbDataAdapter
+        Dim zadapter2 As OleDb.OleDbDataAdapter
         Dim ztable2 As DataTable
 
         Dim zcriteria_sql As String = ""
@@ -39,20 +39,20 @@ Partial Class PrintPP1Pdf
         ' Report rows keep the pCounter order. Only rows whose pg is the text '1' are read.
         zSql_result = "SELECT * from PP1_Body where (ID = ? and pg = '1' ) order by pCounter"
 
-        zsql = New OleDb.OleDbDataAdapter(zSql_student, myconn)
+        zadapter = New OleDb.OleDbDataAdapter(zSql_student, myconn)
         ' Without a session UserID this looks up an empty ID, and no student row comes back.
-        zsql.SelectCommand.Parameters.AddWithValue("@ID", If(zxStdid, ""))
+        zadapter.SelectCommand.Parameters.AddWithValue("@ID", If(zxStdid, ""))
         ztable = New DataTable()
-        zsql.Fill(ztable)
+        zadapter.Fill(ztable)
         ' Without a PP1_Data row for the ID there is nothing to print: back to the sign-in page.
         If ztable.Rows.Count = 0 Then
             Server.Transfer("Default.aspx")
         End If
 
-        zsql2 = New OleDb.OleDbDataAdapter(zSql_result, myconn)
-        zsql2.SelectCommand.Parameters.AddWithValue("@ID", If(zxStdid, ""))
+        zadapter2 = New OleDb.OleDbDataAdapter(zSql_result, myconn)
+        zadapter2.SelectCommand.Parameters.AddWithValue("@ID", If(zxStdid, ""))
         ztable2 = New DataTable()
-        zsql2.Fill(ztable2)
+        zadapter2.Fill(ztable2)
 
         For Each myrow As DataRow In ztable2.Rows
             ' A DBNull column becomes "" through ToString and so comes back unchanged.
@@ -116,9 +116,9 @@ Partial Class PrintPP1Pdf
         myReportDocument.DataDefinition.FormulaFields("P76").Text = "'" & PrintPP1Pdf2.fquote(Server.MapPath(zpicpath)) & "'"
 
 
-        zsql.Dispose()
+        zadapter.Dispose()
         ztable = Nothing
-        zsql2.Dispose()
+        zadapter2.Dispose()
         ztable2 = Nothing
         myconn.Close()
         exopts = myReportDocument.ExportOptions

@@ -320,7 +320,7 @@ Public Class Default2
         Try
             cmd1.ExecuteNonQuery()
         Catch ex1 As Exception
-            Me.Label3.Text = ex1.Message.ToString
+            Me.Label3.Text = ex1.Message
 
         End Try
         cn1.Close()
@@ -335,7 +335,7 @@ Public Class Default2
         Try
             cmd2.ExecuteNonQuery()
         Catch ex2 As Exception
-            Me.Label3.Text = ex2.Message.ToString
+            Me.Label3.Text = ex2.Message
 
         End Try
         cn2.Close()

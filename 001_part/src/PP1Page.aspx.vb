@@ -554,7 +554,7 @@ Public Class Default4
         Catch ex4 As Exception
             ' A failed update replaces the student header text with the error message, and the
             ' page still renders.
-            Label3.Text = ex4.Message.ToString
+            Label3.Text = ex4.Message
         End Try
         m_Connection4.Close()
         Dim m_Connection8 As New OleDbConnection(cnstr4)
@@ -566,7 +566,7 @@ Public Class Default4
         Try
             m_Command8.ExecuteNonQuery()
         Catch ex8 As Exception
-            Label3.Text = ex8.Message.ToString
+            Label3.Text = ex8.Message
         End Try
         m_Connection8.Close()
 

@@ -63,7 +63,7 @@ Partial Class PrintGradePdf
         fs.Close()
 
 
-        CompPass = CType("YOUR_DB_PASSWORD", String)
+        CompPass = "YOUR_DB_PASSWORD"
         Dim zMyFile As String = Server.MapPath("~/semesterweb.accdb")
 
         Dim cn As New OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & zMyFile & ";Jet OLEDB:Database Password=" & CompPass & ";Persist Security Info=False")
@@ -71,8 +71,8 @@ Partial Class PrintGradePdf
         Dim strSQLSUB As String = ""
         Dim strSQLSB As String = ""
         Dim xSQLInf As String = ""
-        Dim zTableA As String = CType("TRANSCRIPTS", String)
-        Dim zTableSub As String = CType("CREDITS", String)
+        Dim zTableA As String = "TRANSCRIPTS"
+        Dim zTableSub As String = "CREDITS"
 
         strSQL = "SELECT TRANSCRIPTS.Code, SUBJECTS.Titles, SUBJECTS.Types, SUBJECTS.xCredits as [Credits], TRANSCRIPTS.SubjectHours As SubjectHourf, SUBJECTS.SubjectHours, TRANSCRIPTS.xUnitMark as [UnitMark], TRANSCRIPTS.xMidtermMark as [MidtermMark], TRANSCRIPTS.xFinalMark as [FinalMark], TRANSCRIPTS.xTotalMark as [TotalMark], TRANSCRIPTS.Grade, TRANSCRIPTS.Exam_Grade, TRANSCRIPTS.QGrade, TRANSCRIPTS.LGrade " &
              "FROM TRANSCRIPTS INNER JOIN SUBJECTS ON (TRANSCRIPTS.Code = SUBJECTS.Code) AND (TRANSCRIPTS.xYearth = SUBJECTS.xYearth) " &

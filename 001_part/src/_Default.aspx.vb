@@ -193,7 +193,7 @@ Partial Class _Default
             Try
                 command1.ExecuteNonQuery()
             Catch ex As Exception
-                Label4.Text = ex.Message.ToString
+                Label4.Text = ex.Message
             End Try
             conn.Close()
         End If
@@ -224,8 +224,8 @@ Partial Class _Default
 
         Dim thaiblood_table_name1, thaiblood_SelectCommand_str1 As String
 
-        my_username = TextBox1.Text.ToString
-        my_password = TextBox2.Text.ToString
+        my_username = TextBox1.Text
+        my_password = TextBox2.Text
 
         thaiblood_connect_string1 = MyNameTelroren()
 
@@ -363,8 +363,8 @@ Partial Class _Default
 
         Dim thaiblood_table_name1, thaiblood_SelectCommand_str1 As String
 
-        my_username = TextBox1.Text.ToString
-        my_password = TextBox2.Text.ToString
+        my_username = TextBox1.Text
+        my_password = TextBox2.Text
 
         thaiblood_connect_string1 = MyNameTelroren()
 

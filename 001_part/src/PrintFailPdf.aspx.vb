@@ -213,7 +213,7 @@ Partial Public Class PrintFailPdf
         Dim wstr As String
         Dim totch0 As Integer
         rmyname = ""
-        If ztxt.Length <= 5 Then
+        If ztxt.Length <= zmaxch Then
             ' f(n<=5) = n 
             Return ztxt
         End If
@@ -245,7 +245,7 @@ Partial Public Class PrintFailPdf
             totch0 = totch0 + Asc(ztxt.Substring(j - 1, 1))
         Next j
         ' Column count depends on the text and always falls between 5 and 9.
-        c = (totch0 Mod 5) + 5
+        c = (totch0 Mod zmaxch) + zmaxch
 
         ' determines c-cols (5-9 box) by computer base totch0 
         ln = 0

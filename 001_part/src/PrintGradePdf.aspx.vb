@@ -273,7 +273,7 @@ Partial Class PrintGradePdf
             Next xj
 
             '
-            xch = (ztotalA Mod 5) + 5
+            xch = (ztotalA Mod zmaxch) + zmaxch
             xline = 0
             ' This is the ceiling of zTotal / xch. For example, 12 characters in 8 columns gives 2
             ' rows, and the last row holds 4.

@@ -31,13 +31,7 @@ Public Class Default2
         Dim cmdama As OleDbConnection
         Dim adpama As OleDbDataAdapter
         Dim dsama As DataSet
-        Dim cmdx As OleDbConnection
-        Dim adpx As OleDbDataAdapter
-        Dim dsx As DataSet
 
-        Dim zTYam As String
-        Dim TelrorenT As String
-        Dim Ampornday As String
         Dim zsql As String
         Dim cmd As OleDbConnection
         Dim adp As OleDbDataAdapter
@@ -92,7 +86,7 @@ Public Class Default2
         Dim cmd1x As OleDbConnection
         Dim cmd1xx As OleDbConnection
         Dim sqlnm As String
-        Dim adp1ax, adp1axx As OleDbDataAdapter
+        Dim adp1ax As OleDbDataAdapter
         Dim ds1ax, ds1axx As DataSet
 
         cmd1xx = New OleDbConnection(myConnStr)
@@ -143,7 +137,6 @@ Public Class Default2
                 Dim ztxtmid As String
                 ztxtmid = myNAMEX
                 Dim ztxt1 As String
-                Dim mz As Integer
                 Dim mypos As Integer
                 Dim zccc As Integer
 
@@ -181,7 +174,7 @@ Public Class Default2
 
                 ztxt = ztxt + myleft
                 zccc = myNAMEX.Length
-                Dim myik, myik0 As Integer
+                Dim myik As Integer
                 myik = 0
 
                 For k1 = 1 To zccc
@@ -190,7 +183,7 @@ Public Class Default2
                 ' Width is 9 + (sum of character codes mod 9), so it ranges from 9 to 17. For
                 ' example, a sum of 700 gives 700 mod 9 = 7, so the width is 16.
                 myMidNameLen = myik Mod (myMidNameLen) + (myMidNameLen)
-                Dim myk, myk1 As Integer
+                Dim myk As Integer
                 myk = 0
                 ' Row count is the length divided by the width, rounded up. For example, 20
                 ' characters at width 16 need 2 rows.
@@ -258,7 +251,6 @@ Public Class Default2
             Me.Server.Transfer("Default.aspx")
         End If
 
-        Dim nomyam As Integer
         '--------------------------------------------------------------------------------
 
         cmdama = New OleDbConnection(myConnStr)
@@ -402,7 +394,6 @@ Public Class Default2
             Dim ztxtmid As String
             ztxtmid = ztxt
             Dim ztxt1 As String
-            Dim mz As Integer
             Dim mypos As Integer
             Dim zccc As Integer
 
@@ -437,14 +428,14 @@ Public Class Default2
 
             ztxtx = ztxtx + myleft
             zccc = ztxt.Length
-            Dim myik, myik0 As Integer
+            Dim myik As Integer
             myik = 0
 
             For k1 = 1 To zccc
                 myik = myik + Asc(ztxt.Substring(k1 - 1, 1))
             Next
             myMidNameLen = myik Mod (myMidNameLen) + (myMidNameLen)
-            Dim myk, myk1 As Integer
+            Dim myk As Integer
             myk = 0
             If zccc Mod myMidNameLen > 0 Then
                 myk = CInt(Int(zccc / myMidNameLen) + 1)

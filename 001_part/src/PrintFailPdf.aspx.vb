@@ -20,7 +20,6 @@ Partial Public Class PrintFailPdf
         Dim rptFName As String
         Dim report As New ReportDocument()
 
-        Dim strFileName As String
         Dim strStdID As String
         Dim xImage As String
 

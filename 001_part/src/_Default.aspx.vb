@@ -21,8 +21,7 @@ Partial Class _Default
 
         Dim my_name1_1, my_name2_2, my_file_path As String
         Dim myFileStream As FileStream
-        Dim myDBFile0, myDBFile As String
-        Dim myFileStream1 As FileStream
+        Dim myDBFile As String
         Dim my_name_now, my_name_yesterday, my_puan As String
 
         Dim my_d As String = "?"
@@ -214,7 +213,7 @@ Partial Class _Default
 
     Protected Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
 
-        Dim thaiblood_connect_string1, thaiblood_connect_string2 As String
+        Dim thaiblood_connect_string1 As String
         Dim thaiblood_dataConnect_bridge1 As OleDbConnection
 
         Dim thaiblood_dataAdapter1 As OleDbDataAdapter
@@ -222,7 +221,7 @@ Partial Class _Default
 
         Dim my_username, my_password As String
 
-        Dim thaiblood_table_name1, thaiblood_SelectCommand_str1 As String
+        Dim thaiblood_SelectCommand_str1 As String
 
         my_username = TextBox1.Text
         my_password = TextBox2.Text
@@ -361,7 +360,7 @@ Partial Class _Default
 
         Dim my_username, my_password As String
 
-        Dim thaiblood_table_name1, thaiblood_SelectCommand_str1 As String
+        Dim thaiblood_SelectCommand_str1 As String
 
         my_username = TextBox1.Text
         my_password = TextBox2.Text

@@ -228,33 +228,24 @@ Partial Class PrintGradePdf
             Dim zEng As Char = ""
             Dim zstr As String = ""
             Dim b As Integer = 0
-            '****************************** Part 1***************************************************************
-            '****** ' Start 1 Specify variable
             zTotal = 0
             xch = 0
             xline = 0
             xj = 0
             xk = 0
             znt = 0
-            '******Start 1.1
             zTotal = ztexts.Length
-            '***** step 1.2 Move reverse order form string From End Left to First Right
             xchr = ""
             zEng = ""
             zstr = ""
             xj = 0
             xk = 0
-            xk = 0
-            ' Steps 1.2 and 1.3 take every second character counting back from the end, then the
+            ' These two loops take every second character counting back from the end, then the
             ' skipped ones in forward order. For example, "abcde" becomes "ecabd".
             For xj = zTotal To 1 Step -2
                 xchr = ztexts.Substring(xj - 1, 1)
                 yStr = yStr & xchr
             Next
-            '
-            '******Step 1.3  Loading again if zTotal is not full for Line Example zTotal = 65 xin 13 chars 1Line
-            '***** So last lins can't 13 chars  reload for set chars in last column
-            '
             zstr = ""
             For xj = zTotal - 1 To 1 Step -2
                 xchr = ztexts.Substring(xj - 1, 1)
@@ -262,9 +253,6 @@ Partial Class PrintGradePdf
             Next
             '
             yStr = yStr & zstr
-            '
-            '** step 1.4 Switch From sSTR to array character with fix column 5,7,9,11,13
-            '
             '**** Count Total
             zTotal = ztxt.Length
             Dim ztotalA As Integer = 0

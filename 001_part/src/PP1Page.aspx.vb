@@ -223,18 +223,18 @@ Public Class Default4
         Dim myAdapter5 As OleDbDataAdapter
         Dim myDataSet4 As DataSet
         Dim reccnt As Long
-        Dim sfind As String
-        Dim issmall As Boolean = False
+        Dim selRecStatus As String
+        Dim isrank As Boolean = False
         Dim isprint As Boolean = False
         Dim selCount As String = ""
 
         username = Session("UserID")
         password = Session("UserPW")
 
-        sfind = ""
+        selRecStatus = ""
         selCount = ""
 
-        issmall = False
+        isrank = False
         isprint = False
 
         ' Open Config.txt to check Config 
@@ -251,7 +251,7 @@ Public Class Default4
         ' therefore counts as missing, and the second line is then never read.
         If myStr2 <> Nothing Then
             If myStr2 = "RANK=1" Then
-                issmall = True
+                isrank = True
             End If
             myStr2 = objReader2.ReadLine()
             If myStr2 <> Nothing Then
@@ -479,7 +479,7 @@ Public Class Default4
         Label2.Text = Label2.Text & "  [ปีการศึกษา " & myDataSet3.Tables("telroren").Rows(0).Item("xEDBE").ToString() & "]"
         ' This update has no WHERE clause, so every row of Telroren_Sollavia receives the first
         ' row's value plus one.
-        sfind = "update [Telroren_Sollavia] set RecStatus" & myDataSet.Tables("student").Rows(0).Item("xYearth").ToString() & " = " & (myDataSet3.Tables("telroren").Rows(0).Item("RecStatus") + 1).ToString()
+        selRecStatus = "update [Telroren_Sollavia] set RecStatus" & myDataSet.Tables("student").Rows(0).Item("xYearth").ToString() & " = " & (myDataSet3.Tables("telroren").Rows(0).Item("RecStatus") + 1).ToString()
         myDataSet3 = Nothing
         myConnection2.Close()
         myConnection2 = Nothing
@@ -547,7 +547,7 @@ Public Class Default4
         Dim m_Connection4 As New OleDbConnection(cnstr4)
         Dim m_Command4 As OleDbCommand
         m_Connection4.Open()
-        m_Command4 = New OleDbCommand(sfind, m_Connection4)
+        m_Command4 = New OleDbCommand(selRecStatus, m_Connection4)
         ' then I execute my command
         Try
             m_Command4.ExecuteNonQuery()

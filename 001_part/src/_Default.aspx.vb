@@ -170,9 +170,9 @@ Partial Class _Default
             Dim query1 As String = ""
             bridge_dataConnect3 = New OleDbConnection(strConString2)
 
-            Dim rtant_job_table As String = "SELECT top 1 [Created], [xEDBE] , [xTerm], [RecStatus9] FROM [Telroren_Sollavia]"
+            Dim strmy_job_table3 As String = "SELECT top 1 [Created], [xEDBE] , [xTerm], [RecStatus9] FROM [Telroren_Sollavia]"
 
-            dataAdapter3 = New OleDbDataAdapter(rtant_job_table, bridge_dataConnect3)
+            dataAdapter3 = New OleDbDataAdapter(strmy_job_table3, bridge_dataConnect3)
             telroren_data = New DataSet
             dataAdapter3.Fill(telroren_data, "telroren")
 
